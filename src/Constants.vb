@@ -1,0 +1,26 @@
+Public Module Constants
+
+#Region "state managment constants"
+#Region "property names"
+  ''' <summary>
+  ''' The wildcard hook and the prefix check in OnPropertyChanged both rely on every poll property
+  ''' starting with this name.
+  ''' </summary>
+  Public Const PN_POLLQUERY As String = "PollQuery"
+  Public Const PN_POLLQUERY_LANGUAGE As String = "PollQuery/Language"
+  Public Const PN_POLLQUERY_TARGET As String = "PollQuery/Target"
+  Public Const PN_POLLQUERY_VIEWEXISTS As String = "PollQuery/ViewExists"
+  ''' <summary>
+  ''' These are the answer letters that get tallied. Their order sets only the loop order, not the
+  ''' counts.
+  ''' </summary>
+  Friend ReservedKeys() As String = New String() {"D", "C", "B", "A", "E", "F", "G", "H", "I", "J"}
+#End Region
+#End Region
+
+#Region "Colors and fonts"
+  Friend DefaultColor As System.Drawing.Color = Color.White
+  Friend AccentColor As System.Drawing.Color = System.Drawing.Color.FromArgb(3, 170, 109)
+#End Region
+
+End Module
