@@ -702,7 +702,7 @@ Public Class Client
     stateMgr.CommonOperations.RemoveState(classRoom, currentUser, bag)
   End Sub
 
-  Private Sub PollView_Answer(ByVal sTargetLetter As String) Handles pollView.Answer
+  Private Sub PollView_Answer(ByVal sTargetLetter As String) Handles pollView.AnswerSelected
     Dim bag As New PropertyBag
     ' This is the same per-user key that ResetVotes seeds with "Abstain".
     bag.SetProperty("PollQuery/Vote/" & currentUser.ToString, sTargetLetter)
@@ -712,7 +712,7 @@ Public Class Client
     stateMgr.CommonOperations.SetState(classRoom, currentUser, bag)
   End Sub
 
-  Private Sub PollView_Completed() Handles pollView.Completed
+  Private Sub PollView_Completed() Handles pollView.QueryCompleted
     Dim bag As New PropertyBag
 
     bag.Inherit = True

@@ -11,10 +11,10 @@ Public Module Constants
   Public Const PN_POLLQUERY_TARGET As String = "PollQuery/Target"
   Public Const PN_POLLQUERY_VIEWEXISTS As String = "PollQuery/ViewExists"
   ''' <summary>
-  ''' These are the answer letters that get tallied. Their order sets only the loop order, not the
-  ''' counts.
+  ''' These are the answer letters that get tallied. PollForm tags the i-th answer with the i-th
+  ''' letter, so they run in the order in which the answers are keyed.
   ''' </summary>
-  Friend ReservedKeys() As String = New String() {"D", "C", "B", "A", "E", "F", "G", "H", "I", "J"}
+  Friend ReservedKeys() As String = New String() {"A", "B", "C", "D", "E", "F", "G", "H", "I", "J"}
 #End Region
 #End Region
 
