@@ -147,14 +147,18 @@ Public Class Client
     isDisposing = disposing
 
     If disposing Then
+      ' Each window is closed on its own thread, which then disposes and clears it; its thread is
+      ' awaited so that its closing handlers still reach the state service.
+      Dim viewThread As Thread = pollThread
       If pollView IsNot Nothing Then
-        pollView.Dispose()
-        pollView = Nothing
+        ClosePollForm()
+        viewThread.Join()
       End If
 
+      viewThread = tutorThread
       If tutorView IsNot Nothing Then
-        tutorView.Dispose()
-        tutorView = Nothing
+        CloseTutorForm()
+        viewThread.Join()
       End If
 
       If stateMgr IsNot Nothing Then
