@@ -131,10 +131,14 @@ Public Class PollForm
     End Sub
 
     ''' <summary>
-    ''' Runs on the calling thread, unlike the setters above. Every radio button is locked, and only
-    ''' the one whose tag matches is coloured.
+    ''' Like the setters above, runs on the window's own thread. Every radio button is locked, and
+    ''' only the one whose tag matches is coloured.
     ''' </summary>
     Public Sub HighlightAnswer(ByVal answer As String)
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New StatusHandler(AddressOf HighlightAnswer), New Object() {answer})
+            Exit Sub
+        End If
         cmdSubmit.Enabled = False
         Dim rdo As New RadioButton
         Dim ctl As New Control
