@@ -70,7 +70,8 @@ Partial Friend NotInheritable Class TutorForm
   ''' </summary>
   Public Sub SetTotals(ByVal totals As SortedList)
     If Me.InvokeRequired Then
-      Me.BeginInvoke(New TotalsHandler(AddressOf SetTotals), New Object() {totals})
+      ' A window that has closed takes no more totals.
+      If IsHandleCreated Then Me.BeginInvoke(New TotalsHandler(AddressOf SetTotals), New Object() {totals})
       Exit Sub
     End If
     For Each ctrl As Control In AnswerPanel.Controls
