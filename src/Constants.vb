@@ -11,8 +11,8 @@ Public Module Constants
   Public Const PN_POLLQUERY_TARGET As String = "PollQuery/Target"
   Public Const PN_POLLQUERY_VIEWEXISTS As String = "PollQuery/ViewExists"
   ''' <summary>
-  ''' These are the answer letters that get tallied. PollForm tags the i-th answer with the i-th
-  ''' letter, so they run in the order in which the answers are keyed.
+  ''' These are the answer letters that get tallied. PollForm tags the i-th answer, in key order,
+  ''' with the i-th letter, so the letters run in alphabetical order as the answers' keys do.
   ''' </summary>
   Friend ReservedKeys() As String = New String() {"A", "B", "C", "D", "E", "F", "G", "H", "I", "J"}
 #End Region
