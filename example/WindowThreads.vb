@@ -1,5 +1,5 @@
 ' Lets PollQuery's windows, each modal on a thread of its own, run side by side in one process
-' under Mono, as they do on Windows. Two things of Mono's are changed with Lib.Harmony:
+' under Mono, as they do on Windows. Mono is changed with Lib.Harmony where it differs:
 ' - libgdiplus lays out text through Pango, and Mono's controls keep caches of their own, neither
 '   safe to use from two threads at once: windows drawn at the same moment crash the process.
 '   Each method of Graphics, Font and FontFamily, each painting of a control, each layout of a
@@ -88,13 +88,18 @@ Public Module WindowThreads
 
   Private Function ActiveHere() As Form
     Dim active As Form = Form.ActiveForm
-    If active IsNot Nothing AndAlso active.InvokeRequired Then Return Nothing
+    If active IsNot Nothing AndAlso Not Here(active) Then Return Nothing
     Return active
   End Function
 
   Private Function EnabledHere(ByVal form As Control, ByVal dialog As Form) As Boolean
+    Return form IsNot dialog AndAlso form.Enabled AndAlso Here(form)
+  End Function
+
+  ''' <summary>Whether the form was loaded on this thread.</summary>
+  Private Function Here(ByVal form As Control) As Boolean
     Dim thread As Thread = Nothing
-    Return form IsNot dialog AndAlso form.Enabled AndAlso LoadedOn.TryGetValue(form, thread) AndAlso thread Is Thread.CurrentThread
+    Return LoadedOn.TryGetValue(form, thread) AndAlso thread Is Thread.CurrentThread
   End Function
 
   ''' <summary>A form that loads is noted as its thread's, and gets the timer that keeps its thread awake.</summary>
