@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports STM
 Imports Xunit
 
 ''' <summary>Jobs 9 to 12: what the host calls on a Client while a poll runs.</summary>
