@@ -434,6 +434,7 @@ Public Class Client
       ' The form is disposed and cleared once the dialog returns, so the next ViewExists Add
       ' opens a new one.
       pollView.Dispose()
+      tempform.Dispose()
       pollView = Nothing
     End If
 
@@ -489,6 +490,8 @@ Public Class Client
     ' closes.
     If pollThread Is Nothing Then
       pollThread = New Thread(New ThreadStart(AddressOf ShowPollForm))
+      ' A Windows Forms window needs a single-threaded apartment on the thread that runs it.
+      pollThread.SetApartmentState(ApartmentState.STA)
       pollThread.Start()
     End If
   End Sub

@@ -57,6 +57,9 @@ Public Class PollTests
       Assert.Equal({"A", "B", "C"}, Lesson.Answers(pv).Select(Function(r) CStr(r.Tag)))
       Assert.EndsWith("Berlin", Lesson.Answers(pv)(0).Text)
       Assert.False(Lesson.Submit(pv).Enabled)
+      Dim apartment As System.Threading.ApartmentState
+      Lesson.OnUi(pv, Sub() apartment = System.Threading.Thread.CurrentThread.GetApartmentState())
+      Assert.Equal(System.Threading.ApartmentState.STA, apartment)
     End Using
   End Sub
 
