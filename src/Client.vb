@@ -77,7 +77,7 @@ Public Class Client
   ' *
   ' *    Constructor.
   ' *
-  ' * Paramters
+  ' * Parameters
   ' *    (IN) oSTM As StateManager       -  The State Manager
   ' *    (IN) pLocation As Point         -  Top-left location on screen
   ' *
@@ -142,7 +142,7 @@ Public Class Client
     System.GC.SuppressFinalize(Me)
   End Sub
 
-  Private Sub Dispose(ByVal disposing As [Boolean])    ' same as in VB examples ...we're not sure why this is 'Private', but since the example showed that, we'll use it here
+  Private Sub Dispose(ByVal disposing As Boolean)    ' same as in VB examples ...we're not sure why this is 'Private', but since the example showed that, we'll use it here
     ' Once this is set, OnPropertyChanged ignores all further state events.
     isDisposing = disposing
 
@@ -263,9 +263,7 @@ Public Class Client
       Case Else
         If sPropertyName.StartsWith(Constants.PN_POLLQUERY, StringComparison.OrdinalIgnoreCase) Then
           If Not tutorView Is Nothing Then
-            Dim plist As New SortedList
-            plist = GatherResponses()
-            tutorView.SetTotals(plist)
+            tutorView.SetTotals(GatherResponses())
           End If
         End If
     End Select
@@ -507,7 +505,7 @@ Public Class Client
   ' ************************************************************************
   Private Function GatherResponses() As SortedList
     Dim responses As New SortedList
-    Dim tempstr As String
+    Dim vote As String
     Dim i As Integer
     Dim j As Integer
 
@@ -532,31 +530,28 @@ Public Class Client
             count += slist.Count
 
             For j = 0 To slist.Count - 1
-              tempstr = CType(slist.GetStateListInterface(j).Value, String)
+              vote = CType(slist.GetStateListInterface(j).Value, String)
 
-              Dim tempcode As String
-              Dim tempint As Integer
+              Dim letter As String
 
               ' A letter appears as a key only once someone has chosen it. An unchosen letter is
               ' absent rather than zero. The match is case-sensitive.
-              For k = 0 To Constants.ReservedKeys.GetLength(0) - 1
-                tempcode = Constants.ReservedKeys(k)
+              For k = 0 To Constants.ReservedKeys.Length - 1
+                letter = Constants.ReservedKeys(k)
 
-                If tempstr.Equals(tempcode) Then
-                  If Not responses.ContainsKey(tempcode) Then
-                    responses.Add(tempcode, 0)
+                If vote.Equals(letter) Then
+                  If Not responses.ContainsKey(letter) Then
+                    responses.Add(letter, 0)
                   End If
-                  tempint = CType(responses.Item(tempcode), Integer) + 1
-                  responses.Item(tempcode) = tempint
+                  responses.Item(letter) = CType(responses.Item(letter), Integer) + 1
                 End If
               Next
 
-              If (tempstr.Equals("Abstain")) Then
+              If (vote.Equals("Abstain")) Then
                 If Not responses.ContainsKey("Abstain") Then
                   responses.Add("Abstain", 0)
                 End If
-                tempint = CType(responses.Item("Abstain"), Integer) + 1
-                responses.Item("Abstain") = tempint
+                responses.Item("Abstain") = CType(responses.Item("Abstain"), Integer) + 1
               End If
             Next
           End If
@@ -579,7 +574,6 @@ Public Class Client
   Private Sub RemoveStates()
     Dim atts As New PropertyBag
 
-    atts = New PropertyBag
     atts.SetProperty(Constants.PN_POLLQUERY_VIEWEXISTS, Nothing)
     atts.SetProperty("PollQuery/TargetLetter", Nothing)
     atts.SetProperty(Constants.PN_POLLQUERY, Nothing)
@@ -684,10 +678,10 @@ Public Class Client
   End Sub
 
   Private Sub TutorView_TutorVisible() Handles tutorView.TutorVisible
-    Dim propertybag As New PropertyBag
+    Dim bag As New PropertyBag
 
-    propertybag.SetProperty("PollQuery/StudentViewVisible", True)
-    stateMgr.CommonOperations.SetState(classRoom, currentUser, propertybag)
+    bag.SetProperty("PollQuery/StudentViewVisible", True)
+    stateMgr.CommonOperations.SetState(classRoom, currentUser, bag)
   End Sub
 
   ' ************************************************************************
