@@ -636,8 +636,8 @@ Public Class Client
       If Not user Is Nothing Then
         If (Not user.Equals(pollOwner)) Then
           Dim bag As New PropertyBag
-          ' The key format must match PollView_Answer so that a student's answer overwrites this
-          ' default.
+          ' The key format must match PollView_AnswerSelected so that a student's answer
+          ' overwrites this default.
           bag.SetProperty("PollQuery/Vote/" & user.ToString, "Abstain")
           bag.Inherit = True
           bag.VisibleToAll = True
@@ -703,17 +703,17 @@ Public Class Client
     stateMgr.CommonOperations.RemoveState(classRoom, currentUser, bag)
   End Sub
 
-  Private Sub PollView_Answer(ByVal sTargetLetter As String) Handles pollView.AnswerSelected
+  Private Sub PollView_AnswerSelected(ByVal sAnswer As String) Handles pollView.AnswerSelected
     Dim bag As New PropertyBag
     ' This is the same per-user key that ResetVotes seeds with "Abstain".
-    bag.SetProperty("PollQuery/Vote/" & currentUser.ToString, sTargetLetter)
+    bag.SetProperty("PollQuery/Vote/" & currentUser.ToString, sAnswer)
     bag.Inherit = True
     bag.VisibleToAll = True
 
     stateMgr.CommonOperations.SetState(classRoom, currentUser, bag)
   End Sub
 
-  Private Sub PollView_Completed() Handles pollView.QueryCompleted
+  Private Sub PollView_QueryCompleted() Handles pollView.QueryCompleted
     Dim bag As New PropertyBag
 
     bag.Inherit = True
