@@ -140,10 +140,8 @@ Public Class PollForm
             Exit Sub
         End If
         cmdSubmit.Enabled = False
-        Dim rdo As New RadioButton
-        Dim ctl As New Control
-        For Each ctl In Me.Controls
-            If ctl.GetType() Is rdo.GetType() Then
+        For Each ctl As Control In Me.Controls
+            If ctl.GetType() Is GetType(RadioButton) Then
                 If answer.Equals(ctl.Tag) Then
                     ctl.BackColor = Color.LightGreen
                 End If

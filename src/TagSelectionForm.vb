@@ -11,8 +11,7 @@ Partial Friend NotInheritable Class TagSelectionForm
 
         If Me.Enabled Then
             'Change the backcolor to maintain consistency
-            Dim c As New Control
-            c = DirectCast(sender, Control)
+            Dim c As Control = DirectCast(sender, Control)
             If c.Tag IsNot Nothing Then
                 If mylanguages.gb(INT_PANELS).Equals(CStr(c.Tag)) = False Then
                     ' Leaving the section that is already selected asks nothing and changes
@@ -21,7 +20,7 @@ Partial Friend NotInheritable Class TagSelectionForm
                         ' Only Cancel stops the switch; any other result goes ahead.
                         If MessageBox.Show(mylanguages.fr(INT_LEAVING, INT_ITEMTRANSFER) & " " & CStr(c.Tag), Me.Text, MessageBoxButtons.OKCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1, msgBoxOptions) <> Windows.Forms.DialogResult.Cancel Then
                             pnlButtonPanel = New Panel()
-                            Dim cp As New Control
+                            Dim cp As Control
                             For Each cp In CtlSidebarPanel.Controls
                                 ' GetType Is matches only this exact runtime type, so subclasses
                                 ' of OtherButton's type are not recoloured.

@@ -129,15 +129,14 @@ Partial Friend NotInheritable Class TutorForm
 
   Private Sub Answer_Click(ByVal sender As Object, ByVal e As EventArgs)
     ' Clicks are handled only while SubmitButton is enabled.
-    If CType(SubmitButton, Control).Enabled Then
-      Dim clicked As New Control
-      clicked = CType(sender, Control)
+    If SubmitButton.Enabled Then
+      Dim clicked As Control = CType(sender, Control)
 
       ' Untagged controls, "Abstain" and the answer that is already selected are ignored.
       ' Cancelling the confirmation leaves the current selection unchanged.
-      If clicked.Tag IsNot Nothing AndAlso Not "Abstain".Equals(CStr(clicked.Tag)) AndAlso Not selectedTag.Equals(CStr(clicked.Tag)) AndAlso MessageBox.Show(New System.Text.StringBuilder().Append(mLocalizer.GetResourceString("", "")).Append(" "c).Append(CStr(clicked.Tag)).ToString(), Me.Text, MessageBoxButtons.OKCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1, messageOptions) <> DialogResult.Cancel Then
+      If clicked.Tag IsNot Nothing AndAlso Not "Abstain".Equals(CStr(clicked.Tag)) AndAlso Not selectedTag.Equals(CStr(clicked.Tag)) AndAlso MessageBox.Show(mLocalizer.GetResourceString("", "") & " " & CStr(clicked.Tag), Me.Text, MessageBoxButtons.OKCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1, messageOptions) <> DialogResult.Cancel Then
         HighlightPanel = New Panel()
-        Dim ctrl As New Control
+        Dim ctrl As Control
 
         ' Every answer button except Abstain is reset before one is marked as chosen.
         For Each ctrl In AnswerPanel.Controls
@@ -162,7 +161,7 @@ Partial Friend NotInheritable Class TutorForm
           Next
         End If
 
-        Trace.WriteLine("" & selectedTag)
+        Trace.WriteLine(selectedTag)
       End If
     End If
   End Sub
