@@ -1,6 +1,6 @@
 Public Module Constants
 
-#Region "state managment constants"
+#Region "state management constants"
 #Region "property names"
   ''' <summary>
   ''' The wildcard hook and the prefix check in OnPropertyChanged both rely on every poll property

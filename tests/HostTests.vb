@@ -1,7 +1,7 @@
 Imports System.Reflection
 Imports Xunit
 
-''' <summary>Jobs 9 to 12: what the host calls on a Client while a poll runs.</summary>
+''' <summary>What the host calls on a Client while a poll runs.</summary>
 Public Class HostTests
 
   <Fact>

@@ -1,7 +1,7 @@
 Imports STM
 Imports Xunit
 
-''' <summary>Jobs 1 to 8: a poll from its start to its close.</summary>
+''' <summary>A poll from its start to its close.</summary>
 Public Class PollTests
 
   <Fact>
